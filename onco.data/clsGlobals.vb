@@ -1,0 +1,69 @@
+''' <summary>
+''' The program's globals, shared with the suite's libraries through their DllDeclarations.MyGlobals.
+''' </summary>
+Public Class clsGlobals
+    Public Enum eProgram
+        ONCODICOM = 1
+    End Enum
+
+    Public Class clsPath
+        ''' <summary>The environment folder of the settings file: log files and the error log.</summary>
+        Public Property Environment As String
+    End Class
+
+    ' LoadINIPaths fills this before any clsGlobals exists.
+    Friend Shared ReadOnly moPath As New clsPath
+
+    Public Property Parent As Form
+    Public Property MDI_Client As MdiClient
+    Public Property DevelopmentMode As Boolean
+    Public ReadOnly Property Path As clsPath = moPath
+    Public ReadOnly Property GlobalEvents As clsGlobalEvents = clsGlobalEvents.GetGlobalEvents()
+
+    ''' <summary>The title of the program's message boxes.</summary>
+    Public ReadOnly Property Msg As String
+
+    Public Sub New(ByVal peProgram As eProgram)
+        Msg = peProgram.ToString
+    End Sub
+End Class
+
+''' <summary>
+''' The events that the suite's code raises for the whole process.
+''' </summary>
+Public Class clsGlobalEvents
+    Private Shared ReadOnly moGlobalEvents As New clsGlobalEvents
+
+    Public Event ONCODICOMSettingsChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Public Event ONCODICOMFlushLog(ByVal sender As Object, ByVal e As EventArgs)
+
+    Private Sub New()
+    End Sub
+
+    ''' <summary>The one instance of the process.</summary>
+    Public Shared Function GetGlobalEvents() As clsGlobalEvents
+        Return moGlobalEvents
+    End Function
+
+    Public Sub RaiseONCODICOMSettingsChanged(ByVal sender As Object, ByVal e As EventArgs)
+        RaiseEvent ONCODICOMSettingsChanged(sender, e)
+    End Sub
+
+    Public Sub RaiseONCODICOMFlushLog(ByVal sender As Object, ByVal e As EventArgs)
+        RaiseEvent ONCODICOMFlushLog(sender, e)
+    End Sub
+End Class
+
+Public Module DllDeclarations
+    Public MyGlobals As clsGlobals
+End Module
+
+Public Class DisplayValueClass(Of TDisplay, TValue)
+    Public Property Display As TDisplay
+    Public Property Value As TValue
+
+    Public Sub New(ByVal pDisplay As TDisplay, ByVal pValue As TValue)
+        Display = pDisplay
+        Value = pValue
+    End Sub
+End Class
