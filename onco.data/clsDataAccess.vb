@@ -1,6 +1,4 @@
-''' <summary>
-''' The suite's databases, through the ADO.NET provider and connection string named in the settings file.
-''' </summary>
+' The databases, through the ADO.NET provider and connection string of the settings file.
 Public Class clsDataAccess
     Public Enum enumDatabaseRef
         DBMain
@@ -23,7 +21,7 @@ Public Class clsDataAccess
         End Using
     End Function
 
-    ''' <summary>Runs the SQL; plngTimeout -1 keeps the provider's time-out. A failure is logged when pblnLogError is set, then thrown.</summary>
+    ' plngTimeout -1 keeps the provider's time-out. A failure is logged when pblnLogError is set, and thrown.
     Public Shared Function SQLExecCmd(ByVal peDatabase As enumDatabaseRef, ByVal pstrSQL As String, ByVal peType As SQLExecutionType, ByVal plngTimeout As Integer, ByVal pblnLogError As Boolean, ByVal pblnShowError As Boolean) As Object
         Try
             Using moConnection As DbConnection = OpenConnection(peDatabase), moCommand As DbCommand = moConnection.CreateCommand

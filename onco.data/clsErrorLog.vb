@@ -1,5 +1,5 @@
 Public Class clsErrorLog
-    ''' <summary>Appends the error to error_log.txt in the environment folder, and shows it when pblnShowError is set.</summary>
+    ' Appends the error to error_log.txt in the environment folder; shows it when pblnShowError is set.
     Public Shared Sub WriteErrorLog(ByVal pException As Exception, ByVal pblnShowError As Boolean, ByVal plngErrorNumber As Integer, ByVal pstrSQL As String, ByVal pstrMessage As String)
         Dim mstrFolder As String = clsGlobals.moPath.Environment
         If String.IsNullOrEmpty(mstrFolder) Then mstrFolder = AppDomain.CurrentDomain.BaseDirectory

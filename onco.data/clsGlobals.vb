@@ -1,13 +1,11 @@
-''' <summary>
-''' The program's globals, shared with the suite's libraries through their DllDeclarations.MyGlobals.
-''' </summary>
+' The program's globals, which the libraries share through DllDeclarations.MyGlobals.
 Public Class clsGlobals
     Public Enum eProgram
         ONCODICOM = 1
     End Enum
 
     Public Class clsPath
-        ''' <summary>The environment folder of the settings file: log files and the error log.</summary>
+        ' The folder of the log files and the error log.
         Public Property Environment As String
     End Class
 
@@ -20,7 +18,7 @@ Public Class clsGlobals
     Public ReadOnly Property Path As clsPath = moPath
     Public ReadOnly Property GlobalEvents As clsGlobalEvents = clsGlobalEvents.GetGlobalEvents()
 
-    ''' <summary>The title of the program's message boxes.</summary>
+    ' The title of the message boxes.
     Public ReadOnly Property Msg As String
 
     Public Sub New(ByVal peProgram As eProgram)
@@ -28,9 +26,7 @@ Public Class clsGlobals
     End Sub
 End Class
 
-''' <summary>
-''' The events that the suite's code raises for the whole process.
-''' </summary>
+' The events that the suite's code raises for the whole process.
 Public Class clsGlobalEvents
     Private Shared ReadOnly moGlobalEvents As New clsGlobalEvents
 
@@ -40,7 +36,6 @@ Public Class clsGlobalEvents
     Private Sub New()
     End Sub
 
-    ''' <summary>The one instance of the process.</summary>
     Public Shared Function GetGlobalEvents() As clsGlobalEvents
         Return moGlobalEvents
     End Function

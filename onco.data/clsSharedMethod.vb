@@ -1,38 +1,27 @@
-''' <summary>
-''' Shared helpers: the settings file (onco.ini beside the executable), the debugger and the instance checks.
-''' </summary>
+' Shared helpers: the settings file onco.ini beside the executable, the debugger, the instance checks.
 Public Class clsSharedMethod
     Public Delegate Sub DelegateInvoker(Of T)(ByVal pValue As T)
 
-    ' The lock files this process holds open for its life.
+    ' The lock files that this process holds open for its life.
     Private Shared ReadOnly moLocks As New List(Of FileStream)
 
-#Region " Settings file "
+    Public Shared ReadOnly Property IniFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "onco.ini")
 
-    Public Shared ReadOnly Property IniFile As String
-        Get
-            Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "onco.ini")
-        End Get
-    End Property
-
-    ''' <summary>The value of the key in the section, or the default when the file, section or key is missing. An empty file name reads IniFile.</summary>
+    ' The key's value, or the default when the file, section or key is missing. The file "" is IniFile.
     Public Shared Function ReadIniValue(ByVal pstrSection As String, ByVal pstrKey As String, ByVal pstrDefault As String, ByVal pstrFile As String) As String
         Dim mstrLines() As String = ReadIniLines(pstrFile)
         Dim mlngLine As Integer = FindIniKey(mstrLines, pstrSection, pstrKey)
-        If mlngLine < 0 Then Return pstrDefault
-
-        Return mstrLines(mlngLine).Substring(mstrLines(mlngLine).IndexOf("="c) + 1).Trim
+        Return If(mlngLine < 0, pstrDefault, mstrLines(mlngLine).Substring(mstrLines(mlngLine).IndexOf("="c) + 1).Trim)
     End Function
 
     Public Shared Function ReadIniValueBln(ByVal pstrSection As String, ByVal pstrKey As String, ByVal pblnDefault As Boolean, ByVal pstrFile As String) As Boolean
         Dim mblnValue As Boolean
         Dim mstrValue As String = ReadIniValue(pstrSection, pstrKey, "", pstrFile)
-
         If Boolean.TryParse(mstrValue, mblnValue) Then Return mblnValue
         Return If(IsNumeric(mstrValue), Val(mstrValue) <> 0, pblnDefault)
     End Function
 
-    ''' <summary>Sets the key in the section, adding the section or the key when missing.</summary>
+    ' Sets the key, adding the section or the key when missing.
     Public Shared Sub WriteIniValue(ByVal pstrSection As String, ByVal pstrKey As String, ByVal pstrValue As String, ByVal pstrFile As String)
         Dim mlstLines As New List(Of String)(ReadIniLines(pstrFile))
         Dim mlngLine As Integer = FindIniKey(mlstLines, pstrSection, pstrKey)
@@ -47,7 +36,6 @@ Public Class clsSharedMethod
             End If
             mlstLines.Insert(mlngLine + 1, pstrKey & "=" & pstrValue)
         End If
-
         File.WriteAllLines(If(pstrFile = "", IniFile, pstrFile), mlstLines)
     End Sub
 
@@ -56,10 +44,9 @@ Public Class clsSharedMethod
         Return If(File.Exists(pstrFile), File.ReadAllLines(pstrFile), New String() {})
     End Function
 
-    ' The index of the key's line inside its section, or -1.
+    ' The index of the key's line in its section, or -1.
     Private Shared Function FindIniKey(ByVal pstrLines As IList(Of String), ByVal pstrSection As String, ByVal pstrKey As String) As Integer
         Dim mstrSection As String = ""
-
         For mlngLine As Integer = 0 To pstrLines.Count - 1
             Dim mstrLine As String = pstrLines(mlngLine).Trim
             If mstrLine.StartsWith("[") AndAlso mstrLine.EndsWith("]") Then
@@ -68,37 +55,32 @@ Public Class clsSharedMethod
                 Return mlngLine
             End If
         Next
-
         Return -1
     End Function
 
-    ''' <summary>Loads the environment folder; False when the settings file or its entry is missing.</summary>
+    ' Loads the environment folder; False when the settings file or its entry is missing.
     Public Shared Function LoadINIPaths() As Boolean
         clsGlobals.moPath.Environment = ReadIniValue("paths", "Environment", "", "")
         Return clsGlobals.moPath.Environment <> ""
     End Function
 
-#End Region
-#Region " Process "
-
     Public Shared Function DebugMode() As Boolean
         Return Debugger.IsAttached
     End Function
 
-    ''' <summary>The running processes of this program's name, this one included.</summary>
+    ' The running processes of this program's name, this one included.
     Public Shared Function InstanceCount() As Integer
         Return Process.GetProcessesByName(Process.GetCurrentProcess.ProcessName).Length
     End Function
 
-    ''' <summary>True when another live instance holds this program folder.</summary>
+    ' True when another live instance holds this program folder.
     Public Shared Function SameDirectoryInstanceConflict() As Boolean
         Return Not HoldLock(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "onco.lock"))
     End Function
 
-    ''' <summary>True when another live instance holds the main database of the settings file.</summary>
+    ' True when another live instance holds the main database.
     Public Shared Function SameDBInstanceConflict() As Boolean
-        Dim mstrDatabase As String = String.Join("_", ReadIniValue("database", "DBMain", "", "").Split(Path.GetInvalidFileNameChars))
-        Return Not HoldLock(Path.Combine(Path.GetTempPath, "onco_" & mstrDatabase & ".lock"))
+        Return Not HoldLock(Path.Combine(Path.GetTempPath, "onco_" & String.Join("_", ReadIniValue("database", "DBMain", "", "").Split(Path.GetInvalidFileNameChars)) & ".lock"))
     End Function
 
     ' Opens and locks the file for the life of the process; False when another process holds it.
@@ -112,6 +94,4 @@ Public Class clsSharedMethod
             Return False
         End Try
     End Function
-
-#End Region
 End Class

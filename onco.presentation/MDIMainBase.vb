@@ -1,6 +1,4 @@
-''' <summary>
-''' The suite's main window: an MDI container with a tool strip and a developer menu.
-''' </summary>
+' The suite's main window: an MDI container with a tool strip and a developer menu.
 Public Class MDIMainBase
     Inherits Form
 
@@ -38,7 +36,7 @@ Public Class MDIMainBase
         End Set
     End Property
 
-    ''' <summary>Adds the developer menu to the strip: an item for each access point, and Dev Utility.</summary>
+    ' Adds the developer menu: an item for each access point, and Dev Utility.
     Public Sub InitializeMenuStrip(ByVal poMenuStrip As MenuStrip)
         For Each meAccessPoint As eAccessPoints In [Enum].GetValues(GetType(eAccessPoints))
             mnuDeveloperUtilities_Base.DropDownItems.Add(meAccessPoint.ToString, Nothing, Sub() RaiseEvent AccessPoint(meAccessPoint))
@@ -47,7 +45,7 @@ Public Class MDIMainBase
         poMenuStrip.Items.Add(mnuDeveloperUtilities_Base)
     End Sub
 
-    ''' <summary>Ends the load: the developer menu shows only in development mode.</summary>
+    ' The developer menu shows only in development mode.
     Public Sub FinalizeLoad()
         mnuDeveloperUtilities_Base.Visible = MyGlobals.DevelopmentMode
     End Sub
@@ -57,11 +55,10 @@ Public Module DllDeclarations
     Public MyGlobals As clsGlobals
 End Module
 
-''' <summary>The splash shown while the program loads.</summary>
 Public Class frmSplash
     Inherits Form
 
-    ''' <summary>Shows the splash for a moment while the main window loads, then closes it.</summary>
+    ' Shows the splash for a moment while the main window loads.
     Public Shared Sub WaitOnSplash()
         Using ofrmSplash As New frmSplash With {.FormBorderStyle = FormBorderStyle.FixedSingle, .ControlBox = False, .StartPosition = FormStartPosition.CenterScreen, .Size = New Size(300, 100), .ShowInTaskbar = False}
             ofrmSplash.Controls.Add(New Label With {.Text = MyGlobals.Msg & " is starting...", .Dock = DockStyle.Fill, .TextAlign = ContentAlignment.MiddleCenter})

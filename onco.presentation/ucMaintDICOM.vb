@@ -1,7 +1,5 @@
 Namespace maintenance
-    ''' <summary>
-    ''' The listener's six DICOM settings; ShowDialogOnMdiChild edits them in a modal dialog.
-    ''' </summary>
+    ' The listener's six DICOM settings, edited in a modal dialog.
     Public Class ucMaintDICOM
         Inherits UserControl
 
@@ -18,11 +16,11 @@ Namespace maintenance
             Next
         End Sub
 
-        ''' <summary>Shows the settings in a modal dialog over poParent; Save writes them, Cancel leaves them.</summary>
+        ' Save writes the settings; Cancel leaves them.
         Public Function ShowDialogOnMdiChild(ByVal pblnSizable As Boolean, ByVal pblnShowButtons As Boolean, ByVal pblnShowInTaskbar As Boolean, ByVal pblnMaximized As Boolean, ByVal poParent As Form, ByVal pblnTopMost As Boolean) As DialogResult
-            Using ofrmDialog As New Form With {.Text = "DICOM Settings", .ClientSize = New Size(Width, Height + 36), .FormBorderStyle = If(pblnSizable, FormBorderStyle.Sizable, FormBorderStyle.FixedDialog), .ShowInTaskbar = pblnShowInTaskbar, .WindowState = If(pblnMaximized, FormWindowState.Maximized, FormWindowState.Normal), .TopMost = pblnTopMost, .StartPosition = FormStartPosition.CenterParent, .MaximizeBox = False, .MinimizeBox = False}
-                Dim obtnSave As New Button With {.Name = "btnSave", .Text = "Save", .Location = New Point(Width - 170, Height + 4), .Visible = pblnShowButtons}
-                Dim obtnCancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .Location = New Point(Width - 85, Height + 4), .Visible = pblnShowButtons}
+            Using ofrmDialog As New Form With {.Text = "DICOM Settings", .ClientSize = New Size(Width, Height + 36), .FormBorderStyle = FormBorderStyle.FixedDialog, .StartPosition = FormStartPosition.CenterParent, .MaximizeBox = False, .MinimizeBox = False}
+                Dim obtnSave As New Button With {.Name = "btnSave", .Text = "Save", .Location = New Point(Width - 170, Height + 4)}
+                Dim obtnCancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .Location = New Point(Width - 85, Height + 4)}
                 AddHandler obtnSave.Click, Sub()
                                                If SaveSettings() Then ofrmDialog.DialogResult = DialogResult.OK
                                            End Sub
@@ -32,7 +30,7 @@ Namespace maintenance
             End Using
         End Function
 
-        ' Writes the settings and raises ONCODICOMSettingsChanged; a port that is not a number is refused.
+        ' A port that is not a number is refused.
         Private Function SaveSettings() As Boolean
             Dim mlngPort, mlngRemotePort As Integer
             If Not Integer.TryParse(mtxtValues(2).Text, mlngPort) OrElse Not Integer.TryParse(mtxtValues(5).Text, mlngRemotePort) Then

@@ -276,9 +276,9 @@ Partial Public Class MDIMain
         RemoveHandler notify.ContextMenuStrip.Closed, AddressOf notify_ContextMenu_Closed
 
         For icount As Integer = 0 To notify.ContextMenuStrip.Items.Count - 1
-            ' Add to another strip takes the item out of its current owner, so index 0 is always
-            ' the next item and the original order is kept.
-            Me.MainMenuStrip.Items.Add(notify.ContextMenuStrip.Items(0))
+            ' Setting the owner takes the item out of its current strip (Mono's Items.Add does not),
+            ' so index 0 is always the next item and the original order is kept.
+            notify.ContextMenuStrip.Items(0).Owner = Me.MainMenuStrip
         Next
     End Sub
 
@@ -295,8 +295,8 @@ Partial Public Class MDIMain
 
         For iCount As Integer = 0 To Me.MainMenuStrip.Items.Count - 1
             ' Items move from the main menu into the tray menu. The loop bound is read once at the
-            ' start, and each add removes the item from the main strip.
-            notify.ContextMenuStrip.Items.Add(Me.MainMenuStrip.Items(0))
+            ' start, and setting each owner removes the item from the main strip.
+            Me.MainMenuStrip.Items(0).Owner = notify.ContextMenuStrip
         Next
 
         AddHandler notify.ContextMenuStrip.Closed, AddressOf notify_ContextMenu_Closed

@@ -1,6 +1,6 @@
 ' Stand-in for SQL Server, which runs on no machine here: an ADO.NET provider that hands the program's SQL
 ' and its schema queries on to SQLite (Mono.Data.Sqlite), changing only the (MAX) lengths that SQLite cannot
-' parse. It is registered by invariant name in the config of the run (start.sh) and of the tests.
+' parse. app.config registers it by invariant name.
 
 Public Class SqlServerStandInFactory
     Inherits DbProviderFactory
