@@ -130,7 +130,8 @@ Partial Public Class MDIMain
         Dim milngStartMax As Boolean = ReadIniValueBln("oncodicom", "StartMax", DebugMode(), "")
 
         If milngStartMax = False Then
-            Me.Hide()
+            ' Posted, since the show that raises Load would undo a Hide made during it.
+            Me.BeginInvoke(New MethodInvoker(AddressOf Me.Hide))
         End If
 
         frmSplash.WaitOnSplash()
