@@ -1,4 +1,4 @@
-' The suite's controls, with the designer properties that the forms set. They draw as WinForms draws them.
+' The suite's controls: the designer properties as plain properties.
 Namespace components
     Public Class clsUserControlStyle
         Public Enum eButtonSize

@@ -53,6 +53,18 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
+    Public Sub DeveloperMenuShowsInDevelopmentModeAndRaisesTheAccessPoints()
+        Dim mlstPoints As New List(Of Object)
+        AddHandler Main().AccessPoint, Sub(peAccessPoint) mlstPoints.Add(peAccessPoint)
+        OnUI(Sub()
+                 Dim oMenu As ToolStripMenuItem = Main.MenuStrip.Items.OfType(Of ToolStripMenuItem).Last
+                 mlstPoints.Add(oMenu.Available)
+                 oMenu.DropDownItems(2).PerformClick()
+             End Sub)
+        Assert.Equal({True, MDIMain.eAccessPoints.ForceUpdate}, mlstPoints)
+    End Sub
+
+    <Fact>
     Public Sub SavedSettingsMoveTheListenerToTheNewPort()
         Dim mlngPort As Integer = Main().Invoke(Function() Settings.Port)
         Dim oClick As IAsyncResult = Main.BeginInvoke(Sub() Main.mnuSettings.PerformClick())

@@ -1,7 +1,8 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ' Starts the program once as its own start does, through the application framework's Main on an STA thread,
-' with the stubs' settings file. Its environment folder holds an 11 MB log and a tblTX_Accuray to keep.
+' with the stubs' settings file in development mode. Its environment folder holds an 11 MB log and a
+' tblTX_Accuray to keep.
 Friend Module modProgram
     Friend ReadOnly Environment As String = Path.Combine(Path.GetTempPath, "oncodicom_tests_" & Process.GetCurrentProcess.Id)
     Private moMain As MDIMain
@@ -10,7 +11,7 @@ Friend Module modProgram
         If moMain IsNot Nothing Then Return moMain
         Directory.CreateDirectory(Environment)
         File.WriteAllText(Path.Combine(Environment, "oncodicom_log.txt"), New String("x"c, 11 * 1024 * 1024))
-        File.WriteAllText(IniFile, File.ReadAllText(IniFile.Replace("onco.ini", "stubs.ini")).Replace("ENVIRONMENT", Environment))
+        File.WriteAllText(IniFile, File.ReadAllText(IniFile.Replace("onco.ini", "stubs.ini")).Replace("ENVIRONMENT", Environment).Replace("DevelopmentMode=False", "DevelopmentMode=True"))
         Query("CREATE TABLE tblTX_Accuray (strKept text)")
 
         Dim oThread As New Threading.Thread(Sub() Global.ONCODICOM.My.MyApplication.Main(New String() {})) With {.IsBackground = True}
