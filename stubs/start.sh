@@ -6,7 +6,7 @@ set -e
 cd "$(dirname "$0")/.."
 ENV_DIR="${ONCODICOM_ENV:-$PWD/env}"
 BIN=src/bin/Debug/net48
-dotnet build src -v q -nologo -p:AppConfig="$PWD/stubs/app.config"
+dotnet build src --no-incremental -v q -nologo -p:AppConfig="$PWD/stubs/app.config"
 dotnet build stubs -v q -nologo -o "$BIN"
 mkdir -p "$ENV_DIR"
 sed "s#ENVIRONMENT#$ENV_DIR#g" stubs/onco.ini > "$BIN/onco.ini"
