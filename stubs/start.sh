@@ -6,9 +6,11 @@ set -e
 cd "$(dirname "$0")/.."
 ENV_DIR="${ONCODICOM_ENV:-$PWD/env}"
 BIN=src/bin/Debug/net48
-dotnet build src --no-incremental -v q -nologo -p:AppConfig="$PWD/stubs/app.config"
+dotnet build src -v q -nologo
 dotnet build stubs -v q -nologo -o "$BIN"
 mkdir -p "$ENV_DIR"
 sed "s#ENVIRONMENT#$ENV_DIR#g" stubs/onco.ini > "$BIN/onco.ini"
+# The stand-in's registration goes into the program's config.
+grep -q DbProviderFactories "$BIN/ONCODICOM.exe.config" || sed -i "s#</configuration>#$(grep '<system.data>' stubs/app.config)</configuration>#" "$BIN/ONCODICOM.exe.config"
 cd "$BIN"
 MONO_IOMAP=all exec mono ONCODICOM.exe
