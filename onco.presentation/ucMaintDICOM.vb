@@ -10,7 +10,7 @@ Namespace maintenance
             Dim mstrValues() As String = {Settings.AETitle, Settings.IPAddress, CStr(Settings.Port), Settings.RemoteAETitle, Settings.RemoteIPCSTORE, CStr(Settings.RemotePortCSTORE)}
             Size = New Size(300, 164)
             For mlngIndex As Integer = 0 To 5
-                mtxtValues(mlngIndex) = New TextBox With {.Name = "txt" & mstrLabels(mlngIndex).Replace(" ", "").Replace("-", ""), .Text = mstrValues(mlngIndex), .Location = New Point(130, 8 + mlngIndex * 26), .Width = 160, .ReadOnly = Not pblnAllowEdit}
+                mtxtValues(mlngIndex) = New TextBox With {.Name = "txt" & mstrLabels(mlngIndex).Replace(" ", "").Replace("-", ""), .Text = mstrValues(mlngIndex), .Location = New Point(140, 8 + mlngIndex * 26), .Width = 150, .ReadOnly = Not pblnAllowEdit}
                 Controls.Add(New Label With {.Text = mstrLabels(mlngIndex), .Location = New Point(8, 11 + mlngIndex * 26), .AutoSize = True})
                 Controls.Add(mtxtValues(mlngIndex))
             Next
