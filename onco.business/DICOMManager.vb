@@ -167,11 +167,12 @@ Public Module DICOMManager
                     If mbytType <> 4 Then Throw New InvalidDataException("PDU type " & mbytType & " where P-DATA-TF was expected")
                     Dim mlngPos As Integer
                     While mlngPos + 6 <= mbytPDU.Length
+                        Dim mlngLength As Integer = ReadBigEndian(mbytPDU, mlngPos, 4)
                         mbytContext = mbytPDU(mlngPos + 4)
                         ' Message control header: bit 0 for a command, bit 1 for its last fragment.
-                        If (mbytPDU(mlngPos + 5) And 1) = 1 Then oCommand.Write(mbytPDU, mlngPos + 6, ReadBigEndian(mbytPDU, mlngPos, 4) - 2)
+                        If (mbytPDU(mlngPos + 5) And 1) = 1 Then oCommand.Write(mbytPDU, mlngPos + 6, mlngLength - 2)
                         If mbytPDU(mlngPos + 5) = 3 Then Return New clsDICOMMessage(oCommand.ToArray, eTransferSyntaxUID.IMPLICIT_VR_LE)
-                        mlngPos += 4 + ReadBigEndian(mbytPDU, mlngPos, 4)
+                        mlngPos += 4 + mlngLength
                     End While
                     ReadPDU()
                 Loop
@@ -244,8 +245,9 @@ Public Module DICOMManager
                     Dim mstrAbstract As String = ""
                     Dim mstrTransfer As String = ""
                     For Each oSubItem In ReadItems(oItem.Content, 4)
-                        If oSubItem.Type = &H30 Then mstrAbstract = ReadUID(oSubItem.Content)
-                        If oSubItem.Type = &H40 AndAlso mstrTransfer = "" AndAlso TransferSyntax(ReadUID(oSubItem.Content)) <> 0 Then mstrTransfer = ReadUID(oSubItem.Content)
+                        Dim mstrUID As String = ReadUID(oSubItem.Content)
+                        If oSubItem.Type = &H30 Then mstrAbstract = mstrUID
+                        If oSubItem.Type = &H40 AndAlso mstrTransfer = "" AndAlso TransferSyntax(mstrUID) <> 0 Then mstrTransfer = mstrUID
                     Next
 
                     ' 0: accepted; 3: abstract syntax, 4: transfer syntaxes not supported.

@@ -69,8 +69,9 @@ Public Class clsDICOMMessage
             oElement.Tag = Read(2, oElement.BigEndian) << 16 Or Read(2, oElement.BigEndian)
             If (mblnExplicit OrElse mblnMeta) AndAlso oElement.Tag >> 16 <> &HFFFEUI Then
                 oElement.VR = Encoding.ASCII.GetString(Take(2))
-                If LONG_VRS.Contains(oElement.VR) Then mlngPos += 2
-                oElement.Length = Read(If(LONG_VRS.Contains(oElement.VR), 4, 2), oElement.BigEndian)
+                Dim mblnLong As Boolean = LONG_VRS.Contains(oElement.VR)
+                If mblnLong Then mlngPos += 2
+                oElement.Length = Read(If(mblnLong, 4, 2), oElement.BigEndian)
             Else
                 oElement.Length = Read(4, oElement.BigEndian)
                 If Not mdicVR.TryGetValue(oElement.Tag, oElement.VR) Then oElement.VR = If(oElement.Tag >> 16 = &HFFFEUI, "", If((oElement.Tag And &HFFFFUI) = 0, "UL", "UN"))
@@ -104,7 +105,8 @@ Public Class clsDICOMMessage
 
     Private Function Take(ByVal plngBytes As UInteger) As Byte()
         If mlngPos + CLng(plngBytes) > mbytData.Length Then Throw New EndOfStreamException("The DICOM data ends inside the element at byte " & mlngPos & ".")
-        Take = mbytData.Skip(mlngPos).Take(CInt(plngBytes)).ToArray
+        Take = New Byte(CInt(plngBytes) - 1) {}
+        Array.Copy(mbytData, mlngPos, Take, 0, Take.Length)
         mlngPos += Take.Length
     End Function
 
