@@ -51,7 +51,10 @@ Partial Public Class MDIMain
                 SQLExecCmd(DBMain, "CREATE TABLE tblDICOM_UPS (lngUPSID int IDENTITY(1,1), lngPatientID int, lngStageID int, lngUPSState int, strTransactionUID varchar(64), dblProgress real, strWorkItemCode varchar(10), lngScheduleID int, lngSOPID_RTPlan int, lngSOPID_RTBeamTX int)", ExecuteNonQuery, -1, True, False)
             End If
         Catch ex As Exception
-            Me.Close()
+            ' The error is shown and logged, and End stops the program before the listener starts;
+            ' a close here would only hide the form.
+            WriteErrorLog(ex, True, 0, "", "")
+            End
         End Try
     End Sub
 
@@ -79,16 +82,18 @@ Partial Public Class MDIMain
                 mstrFilename = IO.Path.Combine(MyGlobals.Path.Environment, "oncodicom_log" & CStr(mlngVersion) & ".bak")
             End While
 
-            'copy file to backup filename
-            File.Copy(moLogFileInfo.FullName, mstrFilename)
+            Try
+                'copy file to backup filename
+                File.Copy(moLogFileInfo.FullName, mstrFilename)
 
-            'clear contents of log file
-            Using mWriter As New StreamWriter(moLogFileInfo.FullName, False)
-                mWriter.Write("")
-            End Using
-
-            'reopen stream
-            moLogWriter = New StreamWriter(moLogFileInfo.FullName, True)
+                'clear contents of log file
+                Using mWriter As New StreamWriter(moLogFileInfo.FullName, False)
+                    mWriter.Write("")
+                End Using
+            Finally
+                'reopen stream, also after a failed copy or clear
+                moLogWriter = New StreamWriter(moLogFileInfo.FullName, True)
+            End Try
         End If
     End Sub
 
@@ -105,9 +110,9 @@ Partial Public Class MDIMain
     End Sub
 
     Private Sub RestartListener()
-        'restart if AETitle or Port have changed
-        If moListener.DICOMInterface.AETitle <> Settings.AETitle OrElse moListener.DICOMInterface.Port <> Settings.Port Then
-            Me.moListener.StopListening()
+        'restart if AETitle or Port have changed, or start if the listener is missing after a failed load
+        If moListener Is Nothing OrElse moListener.DICOMInterface.AETitle <> Settings.AETitle OrElse moListener.DICOMInterface.Port <> Settings.Port Then
+            If moListener IsNot Nothing Then Me.moListener.StopListening()
             Me.moListener = Nothing
 
             StartListener()
@@ -185,6 +190,8 @@ Partial Public Class MDIMain
 
     Private Sub mnuViewLog_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuViewLog.Click
         If mfrmDICOM Is Nothing Then
+            ' The form needs a listener, also when it failed to start during load.
+            If moListener Is Nothing Then StartListener()
             mfrmDICOM = New frmDICOM(moListener)
             mfrmDICOM.MdiParent = MyGlobals.Parent
         End If
