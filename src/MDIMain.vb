@@ -29,7 +29,7 @@ Partial Public Class MDIMain
     Private WithEvents mNotifyDropDownMenu As ContextMenuStrip
 
     Public Sub New()
-        MyBase.new()
+        MyBase.New()
         InitializeComponent()
         InitializeMenuStrip(MenuStrip)
         Me.notify.Icon = Me.Icon
@@ -132,9 +132,9 @@ Partial Public Class MDIMain
     End Sub
 
     Protected Overrides Sub OnLoad(e As System.EventArgs)
-        Dim milngStartMax As Boolean = ReadIniValueBln("oncodicom", "StartMax", DebugMode(), "")
+        Dim mblnStartMax As Boolean = ReadIniValueBln("oncodicom", "StartMax", DebugMode(), "")
 
-        If milngStartMax = False Then
+        If mblnStartMax = False Then
             ' Posted, since the show that raises Load would undo a Hide made during it.
             Me.BeginInvoke(New MethodInvoker(AddressOf Me.Hide))
         End If
@@ -240,10 +240,7 @@ Partial Public Class MDIMain
     End Sub
 
     Private Sub mnuAccessPoint_Click(ByVal pAccessPoint As eAccessPoints) Handles MyBase.AccessPoint
-        Dim mblnAllowDevelopment As Boolean
-        mblnAllowDevelopment = MyGlobals.DevelopmentMode
-
-        If mblnAllowDevelopment = False Then Exit Sub
+        If MyGlobals.DevelopmentMode = False Then Exit Sub
         If Me.mnuDeveloperUtilities_Base.Visible = False Then Exit Sub
 
         Select Case pAccessPoint
