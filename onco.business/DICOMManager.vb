@@ -1,6 +1,6 @@
 ' The DICOM listener, an upper-layer SCP on TCP answering C-ECHO, and the calling side of C-ECHO.
 Public Module DICOMManager
-    Private Const VERIFICATION_UID As String = "1.2.840.10008.1.1"
+    Public Const VERIFICATION_UID As String = "1.2.840.10008.1.1"
     Private Const APPLICATION_CONTEXT_UID As String = "1.2.840.10008.3.1.1.1"
     Private Const IMPLEMENTATION_CLASS_UID As String = "2.25.318297401622581240497611349815394406781"
     ' How long either side waits for the other, in milliseconds.

@@ -158,9 +158,8 @@ Public Class frmDICOM
 
     Private Sub ubtnEcho_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ubtnEcho.Click
         With moListener.DICOMInterface
-            ' The listener's own address and AE title are used as both calling and called side;
-            ' the UID is the DICOM Verification SOP Class that C-ECHO uses.
-            Dim pblnResult As Boolean = DICOMManager.clsDICOMListener.clsDICOMSession.TryECHO(.IP, .Port, .AETitle, .AETitle, {modDICOM.eTransferSyntaxUID.IMPLICIT_VR_LE}, {"1.2.840.10008.1.1"})
+            ' The listener's own address and AE title are used as both calling and called side.
+            Dim pblnResult As Boolean = DICOMManager.clsDICOMListener.clsDICOMSession.TryECHO(.IP, .Port, .AETitle, .AETitle, {modDICOM.eTransferSyntaxUID.IMPLICIT_VR_LE}, {DICOMManager.VERIFICATION_UID})
             MessageBox.Show("C-ECHO test result: " & If(pblnResult, "SUCCESS", "FAIL"), MyGlobals.Msg, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
         End With
     End Sub

@@ -43,7 +43,7 @@ Friend Module modProgram
         End Using
     End Function
 
-    Friend Function Echo(ByVal plngPort As Integer, Optional ByVal pstrCalledAE As String = Nothing, Optional ByVal pstrAbstractSyntax As String = "1.2.840.10008.1.1") As Boolean
+    Friend Function Echo(ByVal plngPort As Integer, Optional ByVal pstrCalledAE As String = Nothing, Optional ByVal pstrAbstractSyntax As String = DICOMManager.VERIFICATION_UID) As Boolean
         Return DICOMManager.clsDICOMListener.clsDICOMSession.TryECHO(Settings.IPAddress, plngPort, "TESTSCU", If(pstrCalledAE, Settings.AETitle), {eTransferSyntaxUID.IMPLICIT_VR_LE}, {pstrAbstractSyntax})
     End Function
 End Module
